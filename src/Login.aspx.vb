@@ -84,7 +84,7 @@ Public Class Login
         End If
 
         'ultimate: on success go to main menu
-        If Session("PermissionLevelId") < 2 Then
+        If Session("PermissionLvl") < 2 Then
             Response.Redirect("Main.aspx")
         End If
     End Sub

@@ -65,7 +65,7 @@ Public Class Main
 
 
         'Check whether User at least have Read access to ME
-        If Session("PermissionLevelId") < 2 Then
+        If Session("PermissionLvl") < 2 Then
             ' Users with a permission level below 2 do not see the fifth menu row.
             trMenuRow5.Visible = False
         End If

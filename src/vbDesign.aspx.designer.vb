@@ -10,7 +10,7 @@ Partial Public Class vbDesign
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents title As Global.System.Web.UI.HtmlControls.HtmlGenericControl
+    Public title As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''litPageName control.

@@ -1,0 +1,16 @@
+<%@ Page Inherits="TfsDemo.vbDesign" AutoEventWireup="false" %>
+<%@ Register TagPrefix="uc" TagName="Menu" Src="ucMenu.ascx" %>
+<%@ Register TagPrefix="uc" TagName="BottomNav" Src="ucBottomNav.ascx" %>
+<html>
+<head><title id="title" runat="server"></title></head>
+<body>
+<form id="Form1" runat="server">
+  <uc:Menu id="MyMenu" runat="server" MenuOption="1" />
+  <p><asp:HyperLink id="hlBranchInfo0" runat="server" /></p>
+  <h2><asp:Literal id="litPageName" runat="server" /></h2>
+  <p style="color:red"><asp:Literal id="litErrMessage" runat="server" /></p>
+  <p>The report designer is not available.</p>
+  <uc:BottomNav id="MyBottomNav" runat="server" ShowHelpFlag="0" />
+</form>
+</body>
+</html>
