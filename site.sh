@@ -27,7 +27,7 @@ start() {
       > "$RUN/mariadb-init.log" 2>&1 || return 1
     new=1
   fi
-  mariadbd --user="$(id -un)" --datadir="$RUN/mariadb" --bind-address=127.0.0.1 --port=3306 \
+  mariadbd --user="$(id -un)" --datadir="$RUN/mariadb" --bind-address=127.0.0.1 --port=3306 --skip-name-resolve \
     --socket="$RUN/mariadb.sock" --pid-file="$RUN/mariadb.pid" > "$RUN/mariadb.log" 2>&1 &
   waitport 3306 || return 1
   if [ -n "$new" ]; then
