@@ -62,8 +62,18 @@ Public Class Site
 
     ''' <summary>The full name of the field ending in Suffix inside the table row that holds RowText.</summary>
     Public Function NameInRow(ByVal RowText As String, ByVal Suffix As String) As String
-        Dim Row = Regex.Matches(Html, "<tr[^>]*>(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Cast(Of Match).Last(Function(m) m.Value.Contains(RowText)).Value
-        Return Regex.Match(Row, "name=""([^""]*\$" & Regex.Escape(Suffix) & ")""").Groups(1).Value
+        Return Regex.Match(Row(RowText), "name=""([^""]*\$" & Regex.Escape(Suffix) & ")""").Groups(1).Value
+    End Function
+
+    ''' <summary>The last table row (its HTML) that holds RowText.</summary>
+    Public Function Row(ByVal RowText As String) As String
+        Return Regex.Matches(Html, "<tr[^>]*>(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Cast(Of Match).Last(Function(m) m.Value.Contains(RowText)).Value
+    End Function
+
+    ''' <summary>The value of the option whose text is Text in the list named (or ending in "$") List; "" if none.</summary>
+    Public Function OptionValue(ByVal List As String, ByVal Text As String) As String
+        Dim Options = Regex.Match(Html, "<select[^>]*name=""" & Regex.Escape(FieldName(List)) & """[^>]*>(.*?)</select>", RegexOptions.Singleline).Groups(1).Value
+        Return WebUtility.HtmlDecode(Regex.Match(Options, "value=""([^""]*)"">" & Regex.Escape(WebUtility.HtmlEncode(Text)) & "</option>").Groups(1).Value)
     End Function
 
     ''' <summary>The current value of a field, as it would be posted.</summary>
