@@ -1,7 +1,4 @@
 <%@ Control Inherits="TfsDemo.ucMenu" AutoEventWireup="false" %>
-<script type="text/javascript">
-  if (!window.showHelp) { window.showHelp = function (url) { window.open(url, '_blank'); }; }
-</script>
 <table width="100%" cellspacing="0" cellpadding="2" style="background-color:#EEEEEE">
   <tr>
     <td rowspan="2"><asp:Image id="imgLogo" runat="server" AlternateText="Logo" /></td>

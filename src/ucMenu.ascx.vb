@@ -116,6 +116,8 @@ Public MustInherit Class ucMenu : Inherits System.Web.UI.UserControl
 
          Case "15" 'Help
             ' The script is written ahead of the page output, and the page still renders normally.
+            ' Browsers without window.showHelp get a stand-in that opens the page in a new window.
+            Response.Write("<script>if (!window.showHelp) { window.showHelp = function (url) { window.open(url, '_blank'); }; }</script>")
             Response.Write("<script>window.showHelp('Help.aspx');</script>")
 
          Case "21"

@@ -62,7 +62,9 @@ Public Class LoginMenuTests
         Second.Login(Site.NewName("u"))
         Assert.Contains((Before + 1) & " user(s) online", Second.Html)
         Second.Click("butToolBarTop5")
-        Assert.StartsWith("<script>window.showHelp('Help.aspx');</script>", Second.Html)
+        ' A browser runs the written scripts before the page, so the stand-in must come first.
+        Dim Definition = Second.Html.IndexOf("window.showHelp = function (url) { window.open(url, '_blank'); }")
+        Assert.InRange(Definition, 0, Second.Html.IndexOf("<script>window.showHelp('Help.aspx');</script>") - 1)
     End Sub
 
     <Theory>
