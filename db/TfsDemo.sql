@@ -132,15 +132,10 @@ END //
 -- ---------------------------------------------------------------- Customer
 
 -- CategoryId 0 or NULL (called without the argument) means all categories.
+-- The customers come from spCustomerGetRpt, then their contacts.
 CREATE PROCEDURE spCustomerGetAll(CategoryId INT)
 BEGIN
-    SELECT c.CustomerId, c.CustomerName, c.LookupId, l.LookupDescrip, c.CategoryId, g.CategoryDescrip,
-           c.PostCode, c.PhoneNo, c.NoOfEmployees, c.AccountBalance, c.MailFlag, c.TrxFlag1, c.TrxFlag2
-    FROM Customer c
-    JOIN Lookup l ON l.LookupId = c.LookupId
-    JOIN Category g ON g.CategoryId = c.CategoryId
-    WHERE COALESCE(CategoryId, 0) = 0 OR c.CategoryId = CategoryId
-    ORDER BY c.CustomerId;
+    CALL spCustomerGetRpt(CategoryId);
 
     SELECT ct.ContactId, ct.CustomerId, ct.ContactName, l.LookupDescrip, ct.PhoneNo
     FROM Contact ct
