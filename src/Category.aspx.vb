@@ -99,9 +99,11 @@ Public Class Category
                     litErrMessage.Text = "SQL ERROR: " & myException.Number.ToString & "<br>" & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
                 End If
                 ' Exit Function returns False, because gBlnSucess is still False.
+                myConnect.Close()
                 Exit Function
             Catch myException As Exception
                 litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+                myConnect.Close()
                 Exit Function
             End Try
 

@@ -165,9 +165,11 @@ Public Class Customer
                 litErrMessage.Text = "SQL ERROR: " & err.Number.ToString & "<br>" & err.Message & _
                         "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & strMethodName
             End If
+            strConnect.Close()
             GoTo CloseAndExit
         Catch ex As Exception
             litErrMessage.Text = "ERROR: " & ex.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & strMethodName
+            strConnect.Close()
             GoTo CloseAndExit
         End Try
 

@@ -668,11 +668,13 @@ CheckUpdateFlag:
                     "<br>Please note down/screenshot this message and report to Administrator" & _
                     "<br>Location: " & MyMsg
             End If
+            MyConnection.Close()
             Exit Function
         Catch MyException As Exception
             litErrMessage.Text = "ERROR: " & MyException.Message() & _
                 "<br>Please note down/screenshot this message and report to Administrator" & _
                 "<br>Location: " & MyMsg
+            MyConnection.Close()
             Exit Function
         End Try
 

@@ -114,9 +114,11 @@ Public Class Lookup
             Else
                 litErrMessage.Text = "SQL ERROR: " & ex.Number.ToString & "<br>" & ex.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & CurrentLocation
             End If
+            Connection.Close()
             Exit Function
         Catch ex As Exception
             litErrMessage.Text = "ERROR: " & ex.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & CurrentLocation
+            Connection.Close()
             Exit Function
         End Try
 
