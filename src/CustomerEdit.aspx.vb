@@ -84,6 +84,10 @@ Public Class CustomerEdit
                 End Try
             End If
 
+            If ddlRecordSelector.SelectedItem Is Nothing Then
+                litErrMessage.Text = "No records match the selection criteria..."
+                Exit Sub
+            End If
             If RecordDetailGet(CInt(ddlRecordSelector.SelectedItem.Value)) = False Then Exit Sub
         End If
 

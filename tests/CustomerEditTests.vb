@@ -75,6 +75,18 @@ Public Class CustomerEditTests
         Assert.Equal(Browser.OptionValue("ddlCategorySelect", OtherCategory), Browser.Value("ddlCategorySelect"))
     End Sub
 
+    <Fact>
+    Public Sub OpenedOnTheListedCategoryAfterItsLastCustomerIsDeletedItMatchesNone()
+        Dim Lookup = "", Category = ""
+        Dim Browser = CustomerAddTests.Start(Lookup, Category)
+        Dim Name = CustomerAddTests.AddCustomer(Browser, Lookup, Category)
+        Browser.Open("Customer.aspx")
+        Browser.PostBack("ddlCategoryFilter", "ddlCategoryFilter=" & Browser.OptionValue("ddlCategoryFilter", Category))
+        Browser.Click(Browser.NameInRow(Name, "butDelete"))
+        Browser.Open("CustomerEdit.aspx")
+        Assert.Contains("No records match the selection criteria...", Browser.Html)
+    End Sub
+
     <Theory>
     <InlineData("butPageItem3", "Customer.aspx")>
     <InlineData("butPageItem4", "CustomerAdd.aspx")>
