@@ -300,7 +300,7 @@ Public Class Customer
                 PrevButton.ImageUrl = "images/bPrevX.gif"
             End If
 
-            If hgMyGrid.CurrentPageIndex <> hgMyGrid.PageCount - 1 Then 'This is not the last page of data?
+            If hgMyGrid.CurrentPageIndex <> (intRowCount - 1) \ hgMyGrid.PageSize Then 'This is not the last page of data?
                 'Next_Buttons Function will display correct data in tool tips for the next page buttons
                 Next_Buttons(intRowCount)
                 'Make sure Next - Last Buttons are enabled since this is not the last page
@@ -474,8 +474,8 @@ CloseAndExit:
         End Try
 
         ' DataGrid throws when CurrentPageIndex is past the last page, so an index beyond the page
-        ' count is reset to the first page before rebinding.
-        If hgMyGrid.CurrentPageIndex > hgMyGrid.PageCount - 1 Then
+        ' count, or the page whose only row was deleted, is reset to the first page before rebinding.
+        If hgMyGrid.CurrentPageIndex > hgMyGrid.PageCount - 1 Or hgMyGrid.Items.Count = 1 Then
             hgMyGrid.CurrentPageIndex = 0
         End If
 
@@ -616,10 +616,10 @@ CloseAndExit:
         ' The next page is the last one, so it holds only the remainder. Example: 25 rows with
         ' size 10 on page index 1 of 3 gives "Next 5 records". 30 rows give a remainder of 0,
         ' which becomes 10.
-        If hgMyGrid.CurrentPageIndex + 1 = hgMyGrid.PageCount - 1 Then
+        If hgMyGrid.CurrentPageIndex + 1 = (argRcdCount - 1) \ hgMyGrid.PageSize Then
             NextButton.ToolTip = "Go to Next " & intRemainder & strRecOrRecs & " > - {Alt}X"
         Else
-            NextButton.ToolTip = "Go to Next " & strPageSize & strRecOrRecs & " > - {Alt}X"
+            NextButton.ToolTip = "Go to Next " & strPageSize & IIf(hgMyGrid.PageSize = 1, " record", " records") & " > - {Alt}X"
         End If
     End Sub
 

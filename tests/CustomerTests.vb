@@ -115,6 +115,24 @@ Public Class CustomerTests
     End Sub
 
     <Fact>
+    Public Sub DeletingTheOnlyRowOfTheLastPageShowsTheFirstPageAsTheOnlyOne()
+        Dim Lookup = "", Category = ""
+        Dim Browser = CustomerAddTests.Start(Lookup, Category)
+        For Count = 1 To 11
+            CustomerAddTests.AddCustomer(Browser, Lookup, Category)
+        Next
+        OpenList(Browser, Category)
+        Assert.Equal("Go to Next 1 record > - {Alt}X", Title(Browser, "NextButton"))
+        Browser.Click("LastButton")
+        Assert.Contains("Page 2 of 2", Browser.Html)
+        Browser.Click(Regex.Match(Browser.Html, "name=""([^""]*\$butDelete)""").Groups(1).Value)
+        Assert.DoesNotContain("ERROR", Browser.Html)
+        Assert.Contains("10 records", Browser.Html)
+        Assert.Contains("Page 1 of 1", Browser.Html)
+        Assert.Contains("isabled", Tag(Browser, "NextButton"))
+    End Sub
+
+    <Fact>
     Public Sub RowEditOpensThatCustomerAndTheToolbarRedirectsToEditAndNew()
         Dim Lookup = "", Category = ""
         Dim Browser = CustomerAddTests.Start(Lookup, Category)
