@@ -31,7 +31,9 @@ Public Class [Global]
 
     Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when the session is started
+        Application.Lock()
         Application("UsersOnLine") = Application("UsersOnLine") + 1
+        Application.UnLock()
         Session("PermissionLvl") = 0
         Session("UserId") = 0
         Session("Logo") = "LogoBlank.gif"
@@ -56,7 +58,9 @@ Public Class [Global]
 
     Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when the session ends
+        Application.Lock()
         Application("UsersOnLine") = Application("UsersOnLine") - 1
+        Application.UnLock()
     End Sub
 
     Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
