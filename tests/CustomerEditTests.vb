@@ -80,8 +80,7 @@ Public Class CustomerEditTests
         Dim Lookup = "", Category = ""
         Dim Browser = CustomerAddTests.Start(Lookup, Category)
         Dim Name = CustomerAddTests.AddCustomer(Browser, Lookup, Category)
-        Browser.Open("Customer.aspx")
-        Browser.PostBack("ddlCategoryFilter", "ddlCategoryFilter=" & Browser.OptionValue("ddlCategoryFilter", Category))
+        CustomerTests.OpenList(Browser, Category)
         Browser.Click(Browser.NameInRow(Name, "butDelete"))
         Browser.Open("CustomerEdit.aspx")
         Assert.Contains("No records match the selection criteria...", Browser.Html)

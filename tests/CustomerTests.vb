@@ -2,7 +2,7 @@
 Public Class CustomerTests
 
     ''' <summary>Opens the customer list filtered to Category.</summary>
-    Private Shared Sub OpenList(ByVal Browser As Site, ByVal Category As String)
+    Friend Shared Sub OpenList(ByVal Browser As Site, ByVal Category As String)
         Browser.Open("Customer.aspx")
         Browser.PostBack("ddlCategoryFilter", "ddlCategoryFilter=" & Browser.OptionValue("ddlCategoryFilter", Category))
     End Sub
@@ -125,7 +125,7 @@ Public Class CustomerTests
         Assert.Equal("Go to Next 1 record > - {Alt}X", Title(Browser, "NextButton"))
         Browser.Click("LastButton")
         Assert.Contains("Page 2 of 2", Browser.Html)
-        Browser.Click(Regex.Match(Browser.Html, "name=""([^""]*\$butDelete)""").Groups(1).Value)
+        Browser.Click("butDelete")
         Assert.DoesNotContain("ERROR", Browser.Html)
         Assert.Contains("10 records", Browser.Html)
         Assert.Contains("Page 1 of 1", Browser.Html)
