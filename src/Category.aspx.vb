@@ -67,9 +67,9 @@ Public Class Category
     ''' litErrMessage set, when the connection string, the query or the view fails.
     ''' </summary>
     Private Function MyGridDataGet() As Boolean
-        Dim gBlnSucess As Boolean = False
+        Dim blnSuccess As Boolean = False
 
-        Dim MyFieldName As String = gTitleText & ":MyGridDataGet()"
+        Dim MyLocation As String = gTitleText & ":MyGridDataGet()"
 
 
         Dim strSqlConnect As String
@@ -96,13 +96,13 @@ Public Class Category
                     ' This is a database error message e.g. PK error
                     litErrMessage.Text = myException.Message
                 Else
-                    litErrMessage.Text = "SQL ERROR: " & myException.Number.ToString & "<br>" & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+                    litErrMessage.Text = "SQL ERROR: " & myException.Number.ToString & "<br>" & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
                 End If
-                ' Exit Function returns False, because gBlnSucess is still False.
+                ' Exit Function returns False, because blnSuccess is still False.
                 myConnect.Close()
                 Exit Function
             Catch myException As Exception
-                litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+                litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
                 myConnect.Close()
                 Exit Function
             End Try
@@ -110,7 +110,7 @@ Public Class Category
             Try
                 DV = MyDataSet.Tables("dsMyData").DefaultView
             Catch myException As Exception
-                litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+                litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
                 ' Paging falls back to the first page if the result cannot be turned into a view.
                 dgMyGrid.CurrentPageIndex = 0
                 Exit Function
@@ -126,11 +126,11 @@ Public Class Category
             dgMyGrid.DataSource = DV
             dgMyGrid.DataBind()
 
-            gBlnSucess = True
+            blnSuccess = True
 
         End If
 
-        Return gBlnSucess
+        Return blnSuccess
 
     End Function
 
@@ -208,7 +208,7 @@ Public Class Category
 
         litErrMessage.Text = ""
 
-        Dim MyFieldName As String = gTitleText & ":dgMyGrid_Delete()"
+        Dim MyLocation As String = gTitleText & ":dgMyGrid_Delete()"
 
         Dim strSqlConnect As String
         Dim strSqlCommand As String = "spCategoryDel"
@@ -249,13 +249,13 @@ Public Class Category
                 ' This is a database error message e.g. PK error
                 litErrMessage.Text = myException.Message
             Else
-                litErrMessage.Text = "SQL ERROR: " & myException.Number.ToString & "<br>" & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+                litErrMessage.Text = "SQL ERROR: " & myException.Number.ToString & "<br>" & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
             End If
             ' Exit Try still runs Finally and then falls through to the rebind, so the grid is
             ' refreshed while the error stays shown.
             Exit Try
         Catch myException As Exception
-            litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+            litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
             Exit Try
         Finally
             'Dispose object
@@ -279,7 +279,7 @@ Public Class Category
     Protected Sub dgMyGrid_Update(ByVal Sender As Object, ByVal E As DataGridCommandEventArgs) Handles dgMyGrid.UpdateCommand
 
         litErrMessage.Text = ""
-        Dim MyFieldName As String = gTitleText & ":dgMyGrid_Update()"
+        Dim MyLocation As String = gTitleText & ":dgMyGrid_Update()"
 
         Dim strSqlConnect As String
         Dim strSqlCommand As String = "spCategorySet"
@@ -334,13 +334,13 @@ Public Class Category
                 ' This is a database error message e.g. PK error
                 litErrMessage.Text = myException.Message
             Else
-                litErrMessage.Text = "SQL ERROR: " & myException.Number.ToString & "<br>" & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+                litErrMessage.Text = "SQL ERROR: " & myException.Number.ToString & "<br>" & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
             End If
             ' On failure the flag stays "Y" and the row stays in edit mode, so the entry can be
             ' corrected and saved again. Finally still closes the connection.
             Exit Sub
         Catch myException As Exception
-            litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+            litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
             Exit Sub
         Finally
             'Dispose object
@@ -380,7 +380,7 @@ Public Class Category
 
         litErrMessage.Text = ""
 
-        Dim MyFieldName As String = gTitleText & ":dgMyGrid_ItemCommand()"
+        Dim MyLocation As String = gTitleText & ":dgMyGrid_ItemCommand()"
 
         '----caters for add ----
         Select Case e.CommandName
@@ -467,11 +467,11 @@ Public Class Category
                         ' This is a database error message e.g. PK error
                         litErrMessage.Text = myException.Message
                     Else
-                        litErrMessage.Text = "SQL ERROR: " & myException.Number.ToString & "<br>" & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+                        litErrMessage.Text = "SQL ERROR: " & myException.Number.ToString & "<br>" & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
                     End If
                     Exit Sub
                 Catch myException As Exception
-                    litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+                    litErrMessage.Text = "ERROR: " & myException.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
                     Exit Sub
                 Finally
                     'Dispose object
@@ -491,7 +491,7 @@ Public Class Category
 
             Case Else 'error...
 
-                litErrMessage.Text = "ERROR: Unexpected Command Name " & e.CommandName.ToString & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyFieldName
+                litErrMessage.Text = "ERROR: Unexpected Command Name " & e.CommandName.ToString & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
 
         End Select
 
@@ -535,7 +535,7 @@ Public Class Category
     ''' not lost.
     ''' </summary>
     Protected Sub OnButtonClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim myFieldName As String = gTitleText & ": OnButtonClick()"
+        Dim MyLocation As String = gTitleText & ": OnButtonClick()"
         litErrMessage.Text = ""
 
         '--check update flag

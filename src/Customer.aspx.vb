@@ -104,7 +104,7 @@ Public Class Customer
         Dim strMethodName As String
         Dim strMyConnect As String
         Dim intRowCount As Int32
-        Dim intReminder As Int32
+        Dim intRemainder As Int32
         Dim intColCount As Int32
         Dim strCommand As String
         Dim strSortField As String
@@ -129,12 +129,12 @@ Public Class Customer
         If ConnectionStringGet(strMyConnect, litErrMessage, gTitleText) = False Then
             Exit Function
         End If
-        Dim strConnect As New SqlConnection
-        strConnect.ConnectionString = strMyConnect
+        Dim sqlConnect As New SqlConnection
+        sqlConnect.ConnectionString = strMyConnect
 
         Try
-            strConnect.Open()
-            Dim adp As New SqlDataAdapter(strCommand, strConnect)
+            sqlConnect.Open()
+            Dim adp As New SqlDataAdapter(strCommand, sqlConnect)
             If CType(Session("tempCategoryId"), String) <> "" Then
                 adp.SelectCommand.Parameters.Add(New SqlParameter("@CategoryId", Session("tempCategoryId")))
             End If
@@ -165,11 +165,11 @@ Public Class Customer
                 litErrMessage.Text = "SQL ERROR: " & err.Number.ToString & "<br>" & err.Message & _
                         "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & strMethodName
             End If
-            strConnect.Close()
+            sqlConnect.Close()
             GoTo CloseAndExit
         Catch ex As Exception
             litErrMessage.Text = "ERROR: " & ex.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & strMethodName
-            strConnect.Close()
+            sqlConnect.Close()
             GoTo CloseAndExit
         End Try
 
@@ -183,8 +183,8 @@ Public Class Customer
         Finally
             ' The data is already filled into the disconnected DataSet, so the connection can be
             ' closed before binding.
-            If Not strConnect Is Nothing Then
-                strConnect.Close()
+            If Not sqlConnect Is Nothing Then
+                sqlConnect.Close()
             End If
         End Try
 
@@ -323,8 +323,8 @@ Public Class Customer
         End If '  If intRowCount = 0 
 
         'Code below is to calculate and display correct field content (x of y) in the Page Count literal
-        intReminder = intRowCount Mod hgMyGrid.PageSize
-        If intReminder = 0 And intRowCount > 0 Then
+        intRemainder = intRowCount Mod hgMyGrid.PageSize
+        If intRemainder = 0 And intRowCount > 0 Then
             litPageData.Text = "Page " & hgMyGrid.CurrentPageIndex + 1 & " of " & (intRowCount \ hgMyGrid.PageSize)
 
         Else
@@ -645,11 +645,11 @@ CloseAndExit:
         If ConnectionStringGet(strMyConnect, litErrMessage, gTitleText) = False Then
             Exit Function
         End If
-        Dim strConnect As New SqlConnection
-        strConnect.ConnectionString = strMyConnect
+        Dim sqlConnect As New SqlConnection
+        sqlConnect.ConnectionString = strMyConnect
         Try
-            strConnect.Open()
-            Dim adp As New SqlDataAdapter(strCommand, strConnect)
+            sqlConnect.Open()
+            Dim adp As New SqlDataAdapter(strCommand, sqlConnect)
             adp.Fill(arDataSet, "DDLDataTable1")
             ddlCategoryFilter.DataSource = arDataSet.Tables("DDLDataTable1").DefaultView
             ddlCategoryFilter.DataBind()
@@ -665,8 +665,8 @@ CloseAndExit:
             litErrMessage.Text = "ERROR: " & ex.Message & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & strMethodName
             Exit Function
         Finally
-            If Not strConnect Is Nothing Then
-                strConnect.Close()
+            If Not sqlConnect Is Nothing Then
+                sqlConnect.Close()
             End If
         End Try
 

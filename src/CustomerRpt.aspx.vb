@@ -11,7 +11,6 @@ Public Class CustomerRpt
     ' ***** Class (form) Load Method
     ' *****************************************************
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim LMI As String = gTitleText & ":Page_Load()"
 
         If SecurityValidate() = False Then
             Return

@@ -302,7 +302,7 @@ Public Class Lookup
         Dim ConnectionSQL As SqlConnection
         Dim TheParameter As SqlParameter
         Dim TheSQL As String
-        Dim TextboxArray As TextBox
+        Dim TheTextBox As TextBox
 
         litErrMessage.Text = ""
 
@@ -330,8 +330,8 @@ Public Class Lookup
 
             ' Create Parameter @LookupDescrip
             TheParameter = New SqlParameter("@LookupDescrip", SqlDbType.VarChar, 100)
-            TextboxArray = CType(E.Item.FindControl("edit_LookupDescrip"), TextBox)
-            TheParameter.Value = TextboxArray.Text
+            TheTextBox = CType(E.Item.FindControl("edit_LookupDescrip"), TextBox)
+            TheParameter.Value = TheTextBox.Text
             cmdSQL.Parameters.Add(TheParameter)
 
             cmdSQL.ExecuteNonQuery()
@@ -388,8 +388,8 @@ Public Class Lookup
         Dim ConnectionSQL As SqlConnection
         Dim TheParameter As SqlParameter
         Dim TheSQL As String
-        Dim ImageButtonArray As ImageButton
-        Dim TextboxArray As TextBox
+        Dim TheImageButton As ImageButton
+        Dim TheTextBox As TextBox
 
         litErrMessage.Text = ""
         CurrentLocation = gTitleText & ":dgMyGrid_ItemCommand()"
@@ -404,14 +404,14 @@ Public Class Lookup
                 End If
                 litUpdateFlag.Text = "Y"
 
-                ImageButtonArray = CType(e.Item.FindControl("butAdd"), ImageButton)
-                ImageButtonArray.Visible = False
-                ImageButtonArray = CType(e.Item.FindControl("butAddSave"), ImageButton)
-                ImageButtonArray.Visible = True
-                ImageButtonArray = CType(e.Item.FindControl("butAddCancel"), ImageButton)
-                ImageButtonArray.Visible = True
-                TextboxArray = CType(e.Item.FindControl("add_LookupDescrip"), TextBox)
-                TextboxArray.Visible = True
+                TheImageButton = CType(e.Item.FindControl("butAdd"), ImageButton)
+                TheImageButton.Visible = False
+                TheImageButton = CType(e.Item.FindControl("butAddSave"), ImageButton)
+                TheImageButton.Visible = True
+                TheImageButton = CType(e.Item.FindControl("butAddCancel"), ImageButton)
+                TheImageButton.Visible = True
+                TheTextBox = CType(e.Item.FindControl("add_LookupDescrip"), TextBox)
+                TheTextBox.Visible = True
 
             Case "AddCancel"
                 litUpdateFlag.Text = "N"
@@ -441,8 +441,8 @@ Public Class Lookup
 
                     ' Create Parameter @LookupDescrip
                     TheParameter = New SqlParameter("@LookupDescrip", SqlDbType.VarChar, 100)
-                    TextboxArray = CType(e.Item.FindControl("add_LookupDescrip"), TextBox)
-                    TheParameter.Value = TextboxArray.Text
+                    TheTextBox = CType(e.Item.FindControl("add_LookupDescrip"), TextBox)
+                    TheParameter.Value = TheTextBox.Text
                     cmdSQL.Parameters.Add(TheParameter)
 
                     cmdSQL.ExecuteNonQuery()
