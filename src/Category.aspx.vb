@@ -146,7 +146,7 @@ Public Class Category
         End If
 
         litErrMessage.Text = ""
-        litSortField.Text = e.SortExpression.ToString
+        litSortField.Text = e.SortExpression
         ' A new order changes which rows fall on each page, so paging restarts at the first page.
         dgMyGrid.CurrentPageIndex = 0
 
@@ -165,7 +165,7 @@ Public Class Category
         litErrMessage.Text = ""
 
         ' EditItemIndex must be set before the rebind so that row renders its edit template.
-        dgMyGrid.EditItemIndex = CInt(E.Item.ItemIndex)
+        dgMyGrid.EditItemIndex = E.Item.ItemIndex
         If MyGridDataGet() = False Then
             Exit Sub
         End If
@@ -235,7 +235,7 @@ Public Class Category
                 MyParameter = New SqlParameter("@CategoryId", SqlDbType.Int)
                 ' DataKeys follows the rows bound on the current page in ItemIndex order, so this
                 ' is the key of the clicked row.
-                MyParameter.Value = dgMyGrid.DataKeys(CInt(E.Item.ItemIndex))
+                MyParameter.Value = dgMyGrid.DataKeys(E.Item.ItemIndex)
                 .Parameters.Add(MyParameter)
 
                 '----------------------------------------------------------------
@@ -304,7 +304,7 @@ Public Class Category
                 Dim MyParameter As SqlParameter
 
                 MyParameter = New SqlParameter("@CategoryId", SqlDbType.Int)
-                MyParameter.Value = dgMyGrid.DataKeys(CInt(E.Item.ItemIndex))
+                MyParameter.Value = dgMyGrid.DataKeys(E.Item.ItemIndex)
                 .Parameters.Add(MyParameter)
 
                 ' Text longer than 100 characters is cut to 100 when sent.
@@ -491,7 +491,7 @@ Public Class Category
 
             Case Else 'error...
 
-                litErrMessage.Text = "ERROR: Unexpected Command Name " & e.CommandName.ToString & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
+                litErrMessage.Text = "ERROR: Unexpected Command Name " & e.CommandName & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & MyLocation
 
         End Select
 

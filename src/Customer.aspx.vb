@@ -363,7 +363,7 @@ CloseAndExit:
     Protected Sub hgMyGrid_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles hgMyGrid.SortCommand
 
         litErrMessage.Text = ""
-        litSortField.Text = e.SortExpression.ToString
+        litSortField.Text = e.SortExpression
         ' Sorting returns to the first page, so the user sees the start of the new order.
         hgMyGrid.CurrentPageIndex = 0
 
@@ -515,7 +515,7 @@ CloseAndExit:
 
         ' CommandArgument is read late bound from the clicked button. Select Case compares
         ' case-sensitively, so arguments must be the exact lowercase words below.
-        Dim arg As String = CType(sender.CommandArgument, String)
+        Dim arg As String = sender.CommandArgument
         litErrMessage.Text = ""
         Select Case arg
             Case "next"
@@ -560,7 +560,7 @@ CloseAndExit:
         Dim strMethodName As String = gTitleText & ":RePage()"
         ' The selected value must be a whole number. The page index is reset because the old index
         ' may not exist at the new size.
-        Session("PageSize") = CInt(ddlPageSize.SelectedItem.Value.ToString)
+        Session("PageSize") = CInt(ddlPageSize.SelectedItem.Value)
         hgMyGrid.CurrentPageIndex = 0
 
         If MyGridDataGet() = False Then

@@ -116,7 +116,7 @@ Public Class CustomerAdd
 
         ' PROCESS BUTTON/OR CONTROL ACTION
         ' ================================
-        argument = CType(sender, Object).CommandArgument
+        argument = sender.CommandArgument
 
         Select Case argument
 
@@ -152,8 +152,8 @@ Public Class CustomerAdd
                     Dim prmMailFlag As New SqlParameter("@MailFlag", SqlDbType.Bit)
 
                     prmCustomerName.Value = CustomerName.Text
-                    prmLookupId.Value = ddlLookupSelect.SelectedItem.Value.ToString()
-                    prmCategoryId.Value = ddlCategorySelect.SelectedItem.Value.ToString()
+                    prmLookupId.Value = ddlLookupSelect.SelectedItem.Value
+                    prmCategoryId.Value = ddlCategorySelect.SelectedItem.Value
                     prmPostCode.Value = PostCode.Text
                     prmPhoneNo.Value = PhoneNo.Text
                     prmNoOfEmployees.Value = NoOfEmployees.Text

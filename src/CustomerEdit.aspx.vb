@@ -178,11 +178,11 @@ Public Class CustomerEdit
                     MyCmd.Parameters.Add(MyParam)
 
                     MyParam = New SqlParameter("@LookupId", SqlDbType.Int)
-                    MyParam.Value = ddlLookupSelect.SelectedItem.Value.ToString
+                    MyParam.Value = ddlLookupSelect.SelectedItem.Value
                     MyCmd.Parameters.Add(MyParam)
 
                     MyParam = New SqlParameter("@CategoryId", SqlDbType.Int)
-                    MyParam.Value = ddlCategorySelect.SelectedItem.Value.ToString
+                    MyParam.Value = ddlCategorySelect.SelectedItem.Value
                     MyCmd.Parameters.Add(MyParam)
 
                     MyParam = New SqlParameter("@PostCode", SqlDbType.VarChar, 15)
@@ -247,7 +247,7 @@ Public Class CustomerEdit
                         If PopulateDropDownLists() = False Then Exit Sub
                     End If
                 End If
-                MyRecId = CInt(ddlRecordSelector.SelectedItem.Value.ToString)
+                MyRecId = CInt(ddlRecordSelector.SelectedItem.Value)
                 If PopulateSelectDropDownList() = False Then Exit Sub
                 Try
                     With ddlRecordSelector
@@ -260,10 +260,10 @@ Public Class CustomerEdit
                         "<br>Location: " & MyMsg
                 End Try
                 txbSavedFlag.Text = 1  '1=text in text-boxes has been treated by encodeHTML script (so must be decoded befre save to database by this script)
-                If RecordDetailGet(CInt(ddlRecordSelector.SelectedItem.Value.ToString)) = False Then Exit Sub
+                If RecordDetailGet(CInt(ddlRecordSelector.SelectedItem.Value)) = False Then Exit Sub
 
             Case "102" 'Cancel changes and redisplay
-                If RecordDetailGet(CInt(ddlRecordSelector.SelectedItem.Value.ToString)) = False Then Exit Sub
+                If RecordDetailGet(CInt(ddlRecordSelector.SelectedItem.Value)) = False Then Exit Sub
 
             Case "103"
                 Response.Redirect("Customer.aspx")
@@ -554,7 +554,7 @@ Public Class CustomerEdit
 
             AccountBalance.Text = CStr(MyDs.Tables("MyPageData").Rows.Item(0).Item("AccountBalance"))
 
-            MailFlag.Checked = IIf(CBool(MyDs.Tables("MyPageData").Rows.Item(0).Item("MailFlag")), "true", "false")
+            MailFlag.Checked = CBool(MyDs.Tables("MyPageData").Rows.Item(0).Item("MailFlag"))
 
             litTransFlag1.Text = IIf(CBool(MyDs.Tables("MyPageData").Rows.Item(0).Item("TrxFlag1")), "&nbsp;&nbsp;This is a new record", "")
             litTransFlag2.Text = IIf(CBool(MyDs.Tables("MyPageData").Rows.Item(0).Item("TrxFlag2")), "&nbsp;&nbsp;This record contains unapproved changes", "")
@@ -578,7 +578,7 @@ CheckUpdateFlag:
             litErrMessage.Text = ""
         End If
 
-        If RecordDetailGet(CInt(ddlRecordSelector.SelectedItem.Value.ToString)) = False Then Exit Sub
+        If RecordDetailGet(CInt(ddlRecordSelector.SelectedItem.Value)) = False Then Exit Sub
 
     End Sub '--ddlSelectIdxChange
 
@@ -596,7 +596,7 @@ CheckUpdateFlag:
         Session("tempCategoryId") = Me.ddlCategoryFilter.SelectedItem.Value
         If PopulateSelectDropDownList() = False Then Exit Sub
         Try
-            If RecordDetailGet(CInt(ddlRecordSelector.SelectedItem.Value.ToString)) = False Then Exit Sub
+            If RecordDetailGet(CInt(ddlRecordSelector.SelectedItem.Value)) = False Then Exit Sub
         Catch
             CustomerId.Text = ""
             CustomerName.Text = ""
@@ -720,7 +720,7 @@ CheckUpdateFlag:
             litErrMessage.Text = ""
         End If
 
-        litSortField.Text = e.SortExpression.ToString
+        litSortField.Text = e.SortExpression
 
         dgMyGrid.CurrentPageIndex = 0 'Go to first page (in case sorting reduces total page count!!!)
 
@@ -1057,7 +1057,7 @@ CheckUpdateFlag:
                 If MyGridDataGet() = False Then Exit Sub
 
             Case Else
-                litErrMessage.Text = "ERROR: Unexpected Command Name " & e.CommandName.ToString & _
+                litErrMessage.Text = "ERROR: Unexpected Command Name " & e.CommandName & _
                     "<br>Please note down/screenshot this message and report to Administrator" & _
                     "<br>Location: " & MyMsg
         End Select

@@ -161,7 +161,7 @@ Public Class Lookup
 
         litErrMessage.Text = ""
 
-        litSortField.Text = e.SortExpression.ToString
+        litSortField.Text = e.SortExpression
         ' A new sort order always starts from the first page.
         dgMyGrid.CurrentPageIndex = 0
 
@@ -187,7 +187,7 @@ Public Class Lookup
         ' in the DataGrid control to enable editing for that item. Be sure
         ' to rebind the DataGrid to the data source to refresh the control.
 
-        dgMyGrid.EditItemIndex = CInt(E.Item.ItemIndex)
+        dgMyGrid.EditItemIndex = E.Item.ItemIndex
         If MyGridDataGet() = False Then
             Exit Sub
         End If
@@ -476,7 +476,7 @@ Public Class Lookup
                 End If
 
             Case Else
-                litErrMessage.Text = "ERROR: Unexpected Command Name " & e.CommandName.ToString & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & CurrentLocation
+                litErrMessage.Text = "ERROR: Unexpected Command Name " & e.CommandName & "<br>Please note down/screenshot this message and report to Administrator<br>Location: " & CurrentLocation
         End Select
 
     End Sub
